@@ -669,11 +669,13 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                             End If
                         Next 'ColorIndex
                         ' Even columns fill the high nibble and odd columns the low one. The byte
-                        ' is emitted after each odd column, so indexes 3 then 10 give &H3A.
+                        ' is emitted after each odd column and after a row's last column, so
+                        ' indexes 3 then 10 give &H3A, and a row of odd width ends in a byte whose
+                        ' low nibble is 0.
                         Value = Value Or If(X Mod 2 = Nothing, _
                             Convert.ToByte(ErrorC * ColorDepth), ErrorC)
                     End If
-                    If X Mod 2 <> Nothing Then
+                    If X Mod 2 <> Nothing OrElse X = .Width - 1 Then
                         Count.Add(Convert.ToByte(Value))
                         Value = Nothing
                     End If

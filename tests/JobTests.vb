@@ -300,4 +300,17 @@ I: R: G: B:
         Assert.False(IO.File.Exists("Bob.act"))
     End Sub
 
+    <Fact>
+    Public Sub OddWidthImage_HoldsBytesPerRowBytesARowAndExportsWithTheSamePixels()
+        Draw("Odd.bmp", 5, 2, Function(X, Y) If(X = 4 - 4 * Y, Color.Blue, Color.Red))
+        IO.File.WriteAllText("Bob.txt", String.Format(Template, "Odd.bmp"))
+        Assert.Empty(Click("ImportActorMenu", IO.Path.Combine(Folder, "Bob.txt")))
+        Assert.Equal(3, ActorImageRecords()(0).BytesPerRow)
+        Assert.Empty(Click("DisplayImageDataMenu"))
+        Assert.EndsWith("Image #0 - Size: 7" & vbLf & "05 11 11 30 31 11 10 " & vbLf, Shown)
+        IO.Directory.CreateDirectory("Out")
+        Assert.Empty(Click("ExportActorMenu", IO.Path.Combine(Folder, "Out")))
+        Assert.Equal(Pixels("Odd.bmp"), Pixels("Out/Bob0.bmp"))
+    End Sub
+
 End Class
