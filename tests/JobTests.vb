@@ -88,6 +88,13 @@ F F F
         Return Answer(Sub() CType(Member(Window, "_" & Name), ToolStripMenuItem).PerformClick(), Choice)
     End Function
 
+    ''' <summary>Loads Bob and shows it in a Display view.</summary>
+    Private Function Display(ByVal Name As String) As String
+        LoadBob()
+        Assert.Empty(Click(Name))
+        Return Shown
+    End Function
+
     Private ReadOnly Property Shown As String
         Get
             Return CType(Member(Window, "_DataBox"), TextBox).Text
@@ -155,8 +162,6 @@ F F F
 
     <Fact>
     Public Sub DisplayAnimationRecordsLists_ShowsRecordCountAndLoopOfEachActionAndWay()
-        LoadBob()
-        Assert.Empty(Click("DisplayAnimationRecordListsMenu"))
         Assert.Equal("Animation record lists:
 
 Action:                Record:    Count:     Loop:
@@ -166,18 +171,16 @@ Walk
 Jump
    Left                    0         2         1
    Right                   1         1         0
-", Shown)
+", Display("DisplayAnimationRecordListsMenu"))
     End Sub
 
     <Fact>
     Public Sub DisplayAnimationRecords_ShowsImageSpeedsAndDirections()
-        LoadBob()
-        Assert.Empty(Click("DisplayAnimationRecordsMenu"))
         Assert.Equal("Animation records:
         Record:         Image:       X Speed:   X Direction:       Y Speed:   Y Direction:
               0              0              3   right                     2   up          
               1              1              4   left                      0   down        
-", Shown)
+", Display("DisplayAnimationRecordsMenu"))
     End Sub
 
     <Fact>
@@ -194,12 +197,10 @@ Jump
 
     <Fact>
     Public Sub DisplayImageData_ShowsTheStoredBytesInChunks()
-        LoadBob()
-        Assert.Empty(Click("DisplayImageDataMenu"))
         Assert.StartsWith("Image data:
 
 Image #0 - Size: 74
-3F 01 10 11 01 20 22 02 20 11 01 10 11 02 20 22 02 10 11 01 ", Shown)
+3F 01 10 11 01 20 22 02 20 11 01 10 11 02 20 22 02 10 11 01 ", Display("DisplayImageDataMenu"))
         Assert.Contains(" 20 22 02 07 10 11 01 10 22 02 20 22 
 ", Shown)
         Assert.EndsWith("
@@ -210,32 +211,26 @@ Image #1 - Size: 5
 
     <Fact>
     Public Sub DisplayImageList_ShowsEachImagesRecord()
-        LoadBob()
-        Assert.Empty(Click("DisplayImageListMenu"))
         Assert.Equal("Image records:
           Image:         Offset:           Size:  Bytes Per Row:          Width:         Height:
                0             217              74               8              16               9
                1             293               5               2               4               2
-", Shown)
+", Display("DisplayImageListMenu"))
     End Sub
 
     <Fact>
     Public Sub DisplayMenuItems_ShowsTheActionAndWayEntries()
-        LoadBob()
-        Assert.Empty(Click("DisplayMenuItemsMenu"))
         Assert.Equal("Actions:
 --Walk\N25600
 --Jump\N25601
 
 Ways:
 --Left\N28160
---Right\N28161", Shown)
+--Right\N28161", Display("DisplayMenuItemsMenu"))
     End Sub
 
     <Fact>
     Public Sub DisplayPalette_ShowsTheSixteenColors()
-        LoadBob()
-        Assert.Empty(Click("DisplayPaletteMenu"))
         Assert.StartsWith("The actor's palette:
 
 I: R: G: B:
@@ -244,7 +239,7 @@ I: R: G: B:
  2 00 FF 00
  3 00 00 FF
  4 88 88 88
-", Shown)
+", Display("DisplayPaletteMenu"))
         Assert.EndsWith("
 14 00 88 88
 15 FF FF FF
