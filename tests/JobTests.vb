@@ -147,7 +147,7 @@ F F F
         Using Keys As Process = Process.Start("xdotool", "search --sync --name ""^" & Title & "$"" windowfocus --sync key alt+F4")
             Dim Exited As Boolean = Program.WaitForExit(30000)
             If Not Exited Then Program.Kill()
-            If Not Keys.HasExited Then Keys.Kill()
+            If Not Keys.WaitForExit(5000) Then Keys.Kill()
             Assert.True(Exited)
             Assert.Equal(0, Program.ExitCode)
         End Using
