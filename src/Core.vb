@@ -586,6 +586,7 @@ Public Function ExportImages(ByVal ExportPath As String) As String()
             ImageNames.Add(ImageName & OneImage.ToString & ".bmp")
             Image.Save(System.IO.Path.Combine(ExportPath, _
                 ImageNames(ImageNames.Count - 1)), ImageFormat.Bmp)
+            Image.Dispose()
         Next
     Catch ExceptionO As Exception
         HandleError(ExceptionO)
@@ -857,14 +858,14 @@ Public Function ImportActor(ByVal ImportPath As String) As String
                     Dim ColorIndex As Integer = Nothing
                     Do
                         OneLine += 1
-                        LineItems = FileLines(OneLine).Split(" "c)
                         If OneLine > FileLines.GetUpperBound(0) OrElse _
                                 FileLines(OneLine) = Nothing Then
                             MessageBox.Show(ColorDepth.ToString & _
                             " colors expected in the palette.", My.Application.Info.Title, _
                             MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                            Exit Do
+                            Return Nothing
                         End If
+                        LineItems = FileLines(OneLine).Split(" "c)
                         ' Each color is stored as {G * 16 + B, R}, the layout ActorPalette reads,
                         ' so the line "A 5 F" gives {&H5F, &H0A}. Exactly 16 lines are read.
                         ImportedPalette.AddRange(New Byte() _

@@ -278,10 +278,13 @@ I: R: G: B:
     End Sub
 
     <Fact>
-    Public Sub ImportActor_RefusesImagesBeforeThePalette()
+    Public Sub ImportActor_RefusesImagesBeforeThePaletteAndAShortPalette()
         IO.File.WriteAllText("Bob.txt", "[Images]" & vbLf & "Bob0.bmp" & vbLf & vbLf & "[Palette]" & vbLf & "0 0 0")
         Assert.Equal({Title & ": The palette must precede the image list."}, Click("ImportActorMenu", IO.Path.Combine(Folder, "Bob.txt")))
         Assert.Equal(Title, Window.Text)
+        Assert.False(IO.File.Exists("Bob.act"))
+        IO.File.WriteAllText("Bob.txt", "[Name]" & vbLf & "Bob" & vbLf & vbLf & "[Palette]" & vbLf & "0 0 0" & vbLf & vbLf)
+        Assert.Equal({Title & ": 16 colors expected in the palette."}, Answer(Sub() ImportActor(IO.Path.Combine(Folder, "Bob.txt"))))
         Assert.False(IO.File.Exists("Bob.act"))
     End Sub
 
