@@ -124,12 +124,12 @@ Public Function ActorAnimationRecords(Optional ByVal Refresh As Boolean = False)
         Dim Offset As Integer
         If Refresh Then
             Animations.Clear()
-            Offset = 80 + GetDWord(42)
+            Offset = LocationsE.ImageRecords + GetDWord(LocationsE.ImageRecordsSize)
             ' The end is the list start minus 6. Because of the zero byte before the lists, this
             ' is one past the last record's start, so the step-6 offsets stop after the last
             ' record. With 2 images and 2 records, the records sit at 108 and 114 and the end is
             ' 115.
-            EndOffset = GetOffset(LocationsE.AnimationRecordListOffset) - 6
+            EndOffset = GetOffset(LocationsE.AnimationRecordListOffset) - AnimationRecordLength
             Do While Offset <= EndOffset
                 With Animations
                     .Add(New AnimationRecordStr With { _
@@ -191,7 +191,7 @@ Public Function ActorImageRecords(Optional ByVal Refresh As Boolean = False) As 
             ' Image records are 14 bytes each, starting at offset 80: DataOffset dword at +0,
             ' BytesPerRow at +4, Height at +6, Width at +8, then four zero bytes. The size field
             ' at 42 counts record bytes, so 28 means two records.
-            EndOffset = 80 + (GetDWord(LocationsE.ImageRecordsSize) - ImageRecordLength)
+            EndOffset = LocationsE.ImageRecords + (GetDWord(LocationsE.ImageRecordsSize) - ImageRecordLength)
             Do While Offset <= EndOffset
                 With Images
                     .Add(New ImageRecordStr With { _
@@ -331,7 +331,7 @@ Public Function CompareColors(ByVal ARGB As System.Drawing.Color, ByVal GBRIndex
     ByVal Palette() As Byte) As Integer()
     Dim Result(2) As Integer
     Try
-        GBRIndex *= 2
+        GBRIndex *= ColorLength
         If Not GBRIndex + 1 > Palette.GetUpperBound(0) Then
             Result(0) = Math.Abs((ARGB.R \ ColorDepth) - Palette(GBRIndex + 1))
             Result(1) = Math.Abs((ARGB.G \ ColorDepth) - ((Palette(GBRIndex) And &HF0) \ ColorDepth))
@@ -420,7 +420,7 @@ Public Sub ExportActor(ByVal ExportPath As String)
         'Export palette index list
         Data &= Environment.NewLine
         Data &= "[Palette]" & Environment.NewLine
-        For OneColor As Integer = 4 To 34 Step ColorLength
+        For OneColor As Integer = LocationsE.Palette To 34 Step ColorLength
             Blue = GetNibble(OneColor, NibblesE.LowNibble)
             Green = GetNibble(OneColor, NibblesE.HighNibble)
             Red = GetNibble(OneColor + 1, NibblesE.LowNibble)
@@ -873,7 +873,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
                             ColorDepth Or Convert.ToInt32(LineItems(2), ColorDepth)), _
                             Convert.ToByte(LineItems(0), ColorDepth)})
                         ColorIndex += 1
-                    Loop While ColorIndex <= 15
+                    Loop While ColorIndex <= ColorDepth - 1
                 ElseIf FileLines(OneLine).ToLower = "[transparent]" Then
                     OneLine += 1
                     ' Or-ing &HFF000000 forces full alpha, so a hex value without an alpha byte
@@ -898,7 +898,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
         ' The two count offsets mark the starts of the second and third planes. The list lines
         ' must give exactly actions * ways rows in action-major order, or the later planes and the
         ' name shift.
-        ImageRecordListOffset = (ActionMenus.Count * WayMenus.Count * 2)
+        ImageRecordListOffset = (ActionMenus.Count * WayMenus.Count * AnimationRecordListItemLength)
         ' Stored offsets are relative to 75, five bytes before the image records at 80. The lists
         ' follow the image records, the animation records and one zero byte: 80 + IRL + AR + 1 =
         ' 75 + (IRL + AR + 6). For example, 2 images and 2 records give 28 + 12 + 6 = 46, so the
@@ -939,7 +939,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
             ' are relative to 75, but each image record holds an absolute file position, so 75 is
             ' added here. For example, an EndOfMenuOffset of 300 puts the first image's length
             ' word at byte 376.
-            Offset = 75 + EndOfMenuOffset + 1
+            Offset = LocationsE.BaseOffset + EndOfMenuOffset + 1
             For Each Image As ImportedImageStr In Images
                 .AddRange(ToBigEndian(Offset, 4))
                 .AddRange(ToBigEndian(Image.BytesPerRow, 2))

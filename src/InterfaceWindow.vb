@@ -111,9 +111,9 @@ Public Class InterfaceWindow
 				.Text &= "-Name: " & ActorName(False) & Environment.NewLine
 				' These are header fields read straight from the loaded bytes: words at 62 and 68
 				' and a double word at 36.
-				.Text &= "-Actions: " & GetWord(62) & Environment.NewLine
-				.Text &= "-Images: " & GetDWord(36) & Environment.NewLine
-				.Text &= "-Ways: " & GetWord(68)
+				.Text &= "-Actions: " & GetWord(LocationsE.ActionCount) & Environment.NewLine
+				.Text &= "-Images: " & GetDWord(LocationsE.ImageCount) & Environment.NewLine
+				.Text &= "-Ways: " & GetWord(LocationsE.WayCount)
 			End With
 		Catch ex As Exception
 			HandleError(ex)
