@@ -100,12 +100,12 @@ Public Function ActorAnimationRecordLists(Optional ByVal Refresh As Boolean = Fa
                 GetWord(LocationsE.WayCount) - 1)
             With Lists
                 Offset = GetOffset(LocationsE.AnimationRecordListOffset)
-                For OneA As Integer = .GetLowerBound(0) To .GetUpperBound(0)
+                For OneField As Integer = .GetLowerBound(0) To .GetUpperBound(0)
                     For OneAction As Integer = .GetLowerBound(1) To .GetUpperBound(1)
                         For OneWay As Integer = .GetLowerBound(2) To .GetUpperBound(2)
                             ' Each item is two bytes and only the second is read, matching the {0,
                             ' value} pairs ImportActor writes.
-                            Lists(OneA, OneAction, OneWay) = ActorData()(Offset + 1)
+                            Lists(OneField, OneAction, OneWay) = ActorData()(Offset + 1)
                             Offset += AnimationRecordListItemLength
                         Next
                     Next
@@ -348,28 +348,28 @@ End Function
 ''' and 36, 102 chunk bytes in all, and a header of {&amp;H66, 0}. Empty input gives just {0, 0}.
 ''' </summary>
 Public Function Compress(ByVal Indexes() As Byte) As Byte()
-    Dim Indexes2 As New List(Of Byte)
+    Dim Compressed As New List(Of Byte)
     Try
-        Dim DataArray As New List(Of Byte)
-        Dim FinalOffsets As New List(Of Byte)
+        Dim Chunk As New List(Of Byte)
+        Dim Chunks As New List(Of Byte)
         Dim Offset As Integer
         Do While Offset < Indexes.Count
-            DataArray.Add(Indexes(Offset))
-            If DataArray.Count = 64 OrElse _
+            Chunk.Add(Indexes(Offset))
+            If Chunk.Count = 64 OrElse _
                     Offset = Indexes.Count - 1 Then
-                FinalOffsets.Add(Convert.ToByte(DataArray.Count - 1))
-                FinalOffsets.AddRange(DataArray)
-                DataArray.Clear()
+                Chunks.Add(Convert.ToByte(Chunk.Count - 1))
+                Chunks.AddRange(Chunk)
+                Chunk.Clear()
             End If
             Offset += 1
         Loop
         ' The 2-byte length header limits the chunk bytes to 65535.
-        Indexes2.AddRange(ToBigEndian(FinalOffsets.Count, 2))
-        Indexes2.AddRange(FinalOffsets)
+        Compressed.AddRange(ToLittleEndian(Chunks.Count, 2))
+        Compressed.AddRange(Chunks)
     Catch ExceptionO As Exception
         HandleError(ExceptionO)
     End Try
-    Return Indexes2.ToArray
+    Return Compressed.ToArray
 End Function
 Public Function DirectionName(ByVal Direction As Integer, Optional ByVal IsHorizontal As Boolean = False) As String
     Dim Name As String = Nothing
@@ -386,17 +386,17 @@ Public Function DirectionName(ByVal Direction As Integer, Optional ByVal IsHoriz
 End Function
 Public Sub ExportActor(ByVal ExportPath As String)
     Try
-        Dim Actions As Integer
+        Dim OneAction As Integer
         Dim AnimationRecordItem As AnimationRecordStr
-        Dim AnimationRecords As Integer
+        Dim Record As Integer
         Dim AnimationRecordLists As Integer(,,) = ActorAnimationRecordLists()
         Dim AnimationRecordListItem As Integer
         Dim Blue As Integer
         Dim Data As String = Nothing
         Dim Green As Integer
         Dim Red As Integer
-        Dim Ways As Integer
-        Dim ListCollection() As String
+        Dim OneWay As Integer
+        Dim ImageNames() As String
         Dim MenuItems As MenuItemsStr = ActorMenuItems()
         Dim Result As String
         'Export file data
@@ -431,8 +431,8 @@ Public Sub ExportActor(ByVal ExportPath As String)
         'Export image list
         Data &= Environment.NewLine
         Data &= "[Images]" & Environment.NewLine
-        ListCollection = ExportImages(ExportPath)
-        For Each Result In ListCollection
+        ImageNames = ExportImages(ExportPath)
+        For Each Result In ImageNames
             Data &= Result & Environment.NewLine
         Next
         'Export animation records
@@ -444,8 +444,7 @@ Public Sub ExportActor(ByVal ExportPath As String)
         Next
         Data &= Environment.NewLine
         For Each AnimationRecordItem In ActorAnimationRecords()
-            ' AnimationRecords here is only the running record number written in the first column.
-            Data &= CStr(AnimationRecords).PadLeft(15)
+            Data &= CStr(Record).PadLeft(15)
             Data &= CStr(AnimationRecordItem.ImageRecord).PadLeft(15)
             Data &= CStr(AnimationRecordItem.XSpeed).PadLeft(15)
             Data &= DirectionName(AnimationRecordItem.XDirection, True).PadRight(12). _
@@ -453,7 +452,7 @@ Public Sub ExportActor(ByVal ExportPath As String)
             Data &= CStr(AnimationRecordItem.YSpeed).PadLeft(15)
             Data &= DirectionName(AnimationRecordItem.YDirection).PadRight(12).PadLeft(15) & _
                 Environment.NewLine
-            AnimationRecords += 1
+            Record += 1
         Next
         'Export animation record lists
         Data &= Environment.NewLine
@@ -464,16 +463,16 @@ Public Sub ExportActor(ByVal ExportPath As String)
         Data &= Environment.NewLine
         ' The menu name lists must have at least as many entries as the header's action and way
         ' counts, which size the list array.
-        For Actions = AnimationRecordLists.GetLowerBound(1) To _
+        For OneAction = AnimationRecordLists.GetLowerBound(1) To _
                 AnimationRecordLists.GetUpperBound(1)
-            Data &= "#" & MenuItemName(MenuItems.Actions(Actions)) & Environment.NewLine
-            For Ways = AnimationRecordLists.GetLowerBound(2) To _
+            Data &= "#" & MenuItemName(MenuItems.Actions(OneAction)) & Environment.NewLine
+            For OneWay = AnimationRecordLists.GetLowerBound(2) To _
                     AnimationRecordLists.GetUpperBound(2)
-                Data &= " #" & MenuItemName(MenuItems.Ways(Ways)) & _
+                Data &= " #" & MenuItemName(MenuItems.Ways(OneWay)) & _
                     Environment.NewLine.PadRight(7)
                 For AnimationRecordListItem = AnimationRecordLists.GetLowerBound(0) To _
                         AnimationRecordLists.GetUpperBound(0)
-                    Data &= AnimationRecordLists(AnimationRecordListItem, Actions, Ways). _
+                    Data &= AnimationRecordLists(AnimationRecordListItem, OneAction, OneWay). _
                      ToString.PadLeft(15)
                 Next
                 Data &= Environment.NewLine
@@ -488,8 +487,8 @@ End Sub
 Public Function ExportImages(ByVal ExportPath As String) As String()
     Dim ImageNames As New List(Of String)
     Try
-        Dim BlueH As Integer = Nothing
-        Dim BlueL As Integer = Nothing
+        Dim HighIndex As Integer = Nothing
+        Dim LowIndex As Integer = Nothing
         Dim DataArray As New List(Of Byte)
         Dim DataBytes As Integer = Nothing
         Dim DataOffset As Integer = Nothing
@@ -567,17 +566,17 @@ Public Function ExportImages(ByVal ExportPath As String) As String()
                         ' Each byte holds two pixels, with the left one in the high nibble: &H3A
                         ' draws palette 3 and then palette 10. Index 0 is drawn with the
                         ' transparent color rather than palette entry 0.
-                        BlueH = (DataArray(Offset) And &HF0) \ ColorDepth
-                        BlueL = DataArray(Offset) And &HF
-                        Image.SetPixel(X, Y, If(BlueH = 0, TransparentColor, _
-                            ActorPalette()(BlueH)))
+                        HighIndex = (DataArray(Offset) And &HF0) \ ColorDepth
+                        LowIndex = DataArray(Offset) And &HF
+                        Image.SetPixel(X, Y, If(HighIndex = 0, TransparentColor, _
+                            ActorPalette()(HighIndex)))
                         'Set Pixel cannot write to a bitmap odd number of pixels
                         'in width when BytesPerRow only accounts for an even
                         'number. Only attempt to write the odd byte when the pixel
                         'is not the last in the bitmap.
                         If X + 1 < .Width Then
-                            Image.SetPixel(X + 1, Y, If(BlueL = 0, TransparentColor, _
-                                ActorPalette()(BlueL)))
+                            Image.SetPixel(X + 1, Y, If(LowIndex = 0, TransparentColor, _
+                                ActorPalette()(LowIndex)))
                         End If
                         Offset += 1
                     Next
@@ -617,14 +616,14 @@ Public Function GetDWord(ByVal Position As Integer) As Integer
 End Function
 Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
     ByVal Transparent As Drawing.Color) As Byte()
-    Dim Count As New List(Of Byte)
+    Dim Indexes As New List(Of Byte)
     Try
-        Dim ErrorC As Integer = Nothing
+        Dim BestIndex As Integer = Nothing
         Dim Done As Boolean = Nothing
         Dim BytesPerRow As Integer = Nothing
         Dim Color As System.Drawing.Color = Nothing
         Dim Comparison() As Integer = {}
-        Dim ErrorP() As Integer = {}
+        Dim BestErrors() As Integer = {}
         Dim Value As Integer = Nothing
         Dim ColorIndex As Integer
         Dim X As Integer
@@ -644,7 +643,7 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                         'The maximum error allowed
                         Comparison = New Integer() {Color.R \ ColorDepth, _
                             Color.G \ ColorDepth, Color.B \ ColorDepth}
-                        ErrorP = New Integer() {ColorDepth, ColorDepth, ColorDepth}
+                        BestErrors = New Integer() {ColorDepth, ColorDepth, ColorDepth}
                         'Color Indexes 0 to 15
                         For ColorIndex = Nothing To ColorDepth - 1
                             'Allow for a perfect match on index 0
@@ -659,14 +658,14 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                             For OneComparison As Integer = Comparison.GetLowerBound(0) To _
                                     Comparison.GetUpperBound(0)
                                 If Comparison(OneComparison) > _
-                                        ErrorP(OneComparison) Then
+                                        BestErrors(OneComparison) Then
                                     Done = False
                                     Exit For
                                 End If
                             Next 'OneComparison
                             If Done Then
-                                ErrorC = ColorIndex
-                                ErrorP = Comparison
+                                BestIndex = ColorIndex
+                                BestErrors = Comparison
                             End If
                         Next 'ColorIndex
                         ' Even columns fill the high nibble and odd columns the low one. The byte
@@ -674,10 +673,10 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                         ' indexes 3 then 10 give &H3A, and a row of odd width ends in a byte whose
                         ' low nibble is 0.
                         Value = Value Or If(X Mod 2 = Nothing, _
-                            Convert.ToByte(ErrorC * ColorDepth), ErrorC)
+                            Convert.ToByte(BestIndex * ColorDepth), BestIndex)
                     End If
                     If X Mod 2 <> Nothing OrElse X = .Width - 1 Then
-                        Count.Add(Convert.ToByte(Value))
+                        Indexes.Add(Convert.ToByte(Value))
                         Value = Nothing
                     End If
                 Next 'X
@@ -686,7 +685,7 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
     Catch ExceptionO As Exception
         HandleError(ExceptionO)
     End Try
-    Return Count.ToArray
+    Return Indexes.ToArray
 End Function
 Public Function GetNibble(ByVal Position As Integer, ByVal Nibble As NibblesE) As Integer
     Try
@@ -736,14 +735,14 @@ Public Function ImportActor(ByVal ImportPath As String) As String
         Dim AnimationRecordLists As New List(Of Byte)
         Dim AnimationRecords As New List(Of Byte)
         Dim FileLines() As String = Nothing
-        Dim ImageRecordListOffset As Integer = Nothing
+        Dim ListPlaneLength As Integer = Nothing
         Dim ImageRecordsLength As Integer = Nothing
         Dim TransparentColor As Color = System.Drawing.Color.White
         Dim WayMenus As New List(Of String)
         Dim ActionMenuOffset As Integer = Nothing
         Dim WayMenuOffset As Integer = Nothing
         Dim ActorNameOffset As Integer = Nothing
-        Dim TempName As New List(Of Byte)
+        Dim NameBytes As New List(Of Byte)
         Dim Actions As New List(Of Byte)
         Dim Ways As New List(Of Byte)
         Dim AnimationCount1Offset As Integer = Nothing
@@ -851,7 +850,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
                 ElseIf FileLines(OneLine).ToLower = "[name]" Then
                     OneLine += 1
                     ActorName = FileLines(OneLine)
-                    TempName = TextToBytes(NamePrefix & ActorName & NameSuffix & _
+                    NameBytes = TextToBytes(NamePrefix & ActorName & NameSuffix & _
                         Delimiter)
                 ElseIf FileLines(OneLine).ToLower = "[palette]" Then
                     Dim LineItems() As String = {}
@@ -898,19 +897,19 @@ Public Function ImportActor(ByVal ImportPath As String) As String
         ' The two count offsets mark the starts of the second and third planes. The list lines
         ' must give exactly actions * ways rows in action-major order, or the later planes and the
         ' name shift.
-        ImageRecordListOffset = (ActionMenus.Count * WayMenus.Count * AnimationRecordListItemLength)
+        ListPlaneLength = (ActionMenus.Count * WayMenus.Count * AnimationRecordListItemLength)
         ' Stored offsets are relative to 75, five bytes before the image records at 80. The lists
         ' follow the image records, the animation records and one zero byte: 80 + IRL + AR + 1 =
         ' 75 + (IRL + AR + 6). For example, 2 images and 2 records give 28 + 12 + 6 = 46, so the
         ' lists start at byte 121.
         AnimationRecordListOffset = ImageRecordsLength + AnimationRecords.Count + 6
-        AnimationCount1Offset = AnimationRecordListOffset + ImageRecordListOffset
-        AnimationCount2Offset = AnimationCount1Offset + ImageRecordListOffset
+        AnimationCount1Offset = AnimationRecordListOffset + ListPlaneLength
+        AnimationCount2Offset = AnimationCount1Offset + ListPlaneLength
         ' The name and menu offsets each point one byte before the text they introduce: the zero
         ' byte written after the lists, then the previous section's last delimiter. The readers
         ' start on that zero byte, and Char.IsControl and the Text IsNot Nothing check skip it.
-        ActorNameOffset = AnimationCount2Offset + ImageRecordListOffset
-        ActionMenuOffset = ActorNameOffset + TempName.Count
+        ActorNameOffset = AnimationCount2Offset + ListPlaneLength
+        ActionMenuOffset = ActorNameOffset + NameBytes.Count
         WayMenuOffset = ActionMenuOffset + Actions.Count
         EndOfMenuOffset = WayMenuOffset + Ways.Count
         ' The order of these writes must match LocationsE. That order is: signature at 1, palette
@@ -922,18 +921,18 @@ Public Function ImportActor(ByVal ImportPath As String) As String
             ' The palette must be exactly 32 bytes (16 lines) for the header positions that follow
             ' to hold.
             .AddRange(ImportedPalette)
-            .AddRange(ToBigEndian(Images.Count, 4))
+            .AddRange(ToLittleEndian(Images.Count, 4))
             .AddRange(New Byte() {Nothing, Nothing})
-            .AddRange(ToBigEndian(ImageRecordsLength, 4))
-            .AddRange(ToBigEndian(AnimationRecordListOffset, 4))
-            .AddRange(ToBigEndian(AnimationCount1Offset, 4))
-            .AddRange(ToBigEndian(AnimationCount2Offset, 4))
-            .AddRange(ToBigEndian(ActorNameOffset, 4))
-            .AddRange(ToBigEndian(ActionMenus.Count, 2))
-            .AddRange(ToBigEndian(ActionMenuOffset, 4))
-            .AddRange(ToBigEndian(WayMenus.Count, 2))
-            .AddRange(ToBigEndian(WayMenuOffset, 4))
-            .AddRange(ToBigEndian(EndOfMenuOffset, 4))
+            .AddRange(ToLittleEndian(ImageRecordsLength, 4))
+            .AddRange(ToLittleEndian(AnimationRecordListOffset, 4))
+            .AddRange(ToLittleEndian(AnimationCount1Offset, 4))
+            .AddRange(ToLittleEndian(AnimationCount2Offset, 4))
+            .AddRange(ToLittleEndian(ActorNameOffset, 4))
+            .AddRange(ToLittleEndian(ActionMenus.Count, 2))
+            .AddRange(ToLittleEndian(ActionMenuOffset, 4))
+            .AddRange(ToLittleEndian(WayMenus.Count, 2))
+            .AddRange(ToLittleEndian(WayMenuOffset, 4))
+            .AddRange(ToLittleEndian(EndOfMenuOffset, 4))
             .AddRange(New Byte() {Nothing, Nothing})
             ' Image data begins right after the last way-menu delimiter. The offsets in the header
             ' are relative to 75, but each image record holds an absolute file position, so 75 is
@@ -941,10 +940,10 @@ Public Function ImportActor(ByVal ImportPath As String) As String
             ' word at byte 376.
             Offset = LocationsE.BaseOffset + EndOfMenuOffset + 1
             For Each Image As ImportedImageStr In Images
-                .AddRange(ToBigEndian(Offset, 4))
-                .AddRange(ToBigEndian(Image.BytesPerRow, 2))
-                .AddRange(ToBigEndian(Image.Height, 2))
-                .AddRange(ToBigEndian(Image.Width, 2))
+                .AddRange(ToLittleEndian(Offset, 4))
+                .AddRange(ToLittleEndian(Image.BytesPerRow, 2))
+                .AddRange(ToLittleEndian(Image.Height, 2))
+                .AddRange(ToLittleEndian(Image.Width, 2))
                 .AddRange(New Byte() {Nothing, Nothing, Nothing, Nothing})
                 Offset += Image.Data.Count
             Next
@@ -959,7 +958,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
                 Next
             Next
             .Add(Nothing)
-            .AddRange(TempName)
+            .AddRange(NameBytes)
             .AddRange(Actions.ToArray)
             .AddRange(Ways.ToArray)
             Array.ForEach(Of ImportedImageStr)(Images.ToArray, _
@@ -1020,16 +1019,15 @@ Private Function TextToBytes(ByVal Text As String) As List(Of Byte)
     Return ByteList
 End Function
 ''' <summary>
-''' Despite the name, the output is least significant byte first, the same order ToggleWord and
-''' ToggleDWord read. For example, (&amp;H1234, 2) gives {&amp;H34, &amp;H12}. Number must fit in
-''' Length bytes.
+''' The output is least significant byte first, the same order ToggleWord and ToggleDWord read.
+''' For example, (&amp;H1234, 2) gives {&amp;H34, &amp;H12}. Number must fit in Length bytes.
 ''' </summary>
-Private Function ToBigEndian(ByVal Number As Integer, ByVal Length As Integer) As Byte()
+Private Function ToLittleEndian(ByVal Number As Integer, ByVal Length As Integer) As Byte()
     Dim Values As New List(Of Byte)
     Try
-        Dim LoopOffset As String = Number.ToString("X").PadLeft(Length * 2, "0"c)
-        For OneInteger As Integer = LoopOffset.Length - 2 To Nothing Step -2
-            Values.Add(Convert.ToByte(LoopOffset.Substring(OneInteger, 2), ColorDepth))
+        Dim HexNumber As String = Number.ToString("X").PadLeft(Length * 2, "0"c)
+        For OneInteger As Integer = HexNumber.Length - 2 To Nothing Step -2
+            Values.Add(Convert.ToByte(HexNumber.Substring(OneInteger, 2), ColorDepth))
         Next
     Catch ExceptionO As Exception
         HandleError(ExceptionO)
