@@ -402,7 +402,6 @@ Public Sub ExportActor(ByVal ExportPath As String)
         'Export file data
         Data &= "[Name]" & Environment.NewLine
         Data &= MenuItemName(ActorName) & Environment.NewLine
-        MenuItems = ActorMenuItems()
         'Export action names
         Data &= Environment.NewLine
         Data &= "[Actions]"
@@ -522,7 +521,7 @@ Public Function ExportImages(ByVal ExportPath As String) As String()
                 ' times. &HC0-&HFF repeat the next byte (Value - &HBF) * 4 times. For example,
                 ' &H43 gives 4 copies, &H82 gives 12 bytes and &HC0 gives 4. &H80 consumes only
                 ' itself.
-                If Value >= TransparentIndex AndAlso _
+                If Value >= 0 AndAlso _
                         Value <= &H3F Then
                     Repeats = Value
                     For Byte1 As Integer = Offset To Offset + Repeats
@@ -638,7 +637,7 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                     Color = .GetPixel(X, Y)
                     If Color = Transparent Then
                         Value = Value Or If(X Mod 2 <> Nothing, _
-                            Convert.ToByte(TransparentIndex), Nothing)
+                            TransparentIndex, Nothing)
                     Else
                         'The maximum error allowed
                         Comparison = New Integer() {Color.R \ ColorDepth, _
@@ -673,7 +672,7 @@ Public Function GetIndexes(ByVal ImageO As Bitmap, ByVal Palette() As Byte, _
                         ' indexes 3 then 10 give &H3A, and a row of odd width ends in a byte whose
                         ' low nibble is 0.
                         Value = Value Or If(X Mod 2 = Nothing, _
-                            Convert.ToByte(BestIndex * ColorDepth), BestIndex)
+                            BestIndex * ColorDepth, BestIndex)
                     End If
                     If X Mod 2 <> Nothing OrElse X = .Width - 1 Then
                         Indexes.Add(Convert.ToByte(Value))
@@ -829,8 +828,7 @@ Public Function ImportActor(ByVal ImportPath As String) As String
                             MessageBoxIcon.Warning)
                         Return Nothing
                     End If
-                    'Convert the
-                    'image to byte data with compression.
+                    'Convert the image to byte data with compression.
                     Do
                         OneLine += 1
                         If OneLine > FileLines.GetUpperBound(0) OrElse _

@@ -1,5 +1,3 @@
-Imports CartoonersActorViewerProgram.CoreModule.MenuItemsStr
-
 ''' <summary>
 ''' Main window. Every view reads the loaded actor and replaces DataBox's text, and each handler
 ''' passes its own errors to HandleError.
@@ -358,7 +356,7 @@ Public Class InterfaceWindow
 						For K As Integer = AnimationLists.GetLowerBound(0) To AnimationLists.GetUpperBound(0)
 							' The array is indexed (K, I, J), so the inner loop runs along the
 							' first dimension and prints one 10-wide column per index. This lines
-							' up with the headings written at 319.
+							' up with the headings written above.
 							.Text &= AnimationLists(K, I, J).ToString.PadLeft(10)
 						Next K
 
