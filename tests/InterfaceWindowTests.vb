@@ -1,9 +1,10 @@
 ''' <summary>
-''' One test for each job of the program, on an actor that each test makes in a folder of its own:
-''' Bob, with two actions, two ways and two images (the first one 16x9, more than one 64-byte chunk,
-''' with pixels in the transparent color), imported from a template through ImportActor.
+''' One test for the window's start and for each of its menu items, on an actor that each test makes
+''' in a folder of its own: Bob, with two actions, two ways and two images (the first one 16x9, more
+''' than one 64-byte chunk, with pixels in the transparent color), imported from a template through
+''' ImportActor.
 ''' </summary>
-Public Class JobTests
+Public Class InterfaceWindowTests
     Implements IDisposable
 
     Private Const Template As String = "[Name]
